@@ -22,6 +22,7 @@ Partial Friend Class Form1
     Private CellaMultiplaStile As String
     Private CellaMultipla As String
     Private ExcelLanguageId As Integer
+    Private str1 As String
     ''' <summary>
     ''' Replaces only the first cell in row NrRiga whose value equals txtCercato, looking at columns
     ''' 1 to at most 30, and returns whether one was replaced.

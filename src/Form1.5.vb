@@ -139,6 +139,41 @@ TrattaErrore:
 	
 	Public Delegate Sub SetExcelVisibleInvoker(ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer)
 	Public Delegate Sub SetLblContatoreTextInvoker(ByVal TextToDisplay As String)
+
+	' Opens lpFile with the shell's verb lpOperation, on the form's thread. Mono's shell never hands a
+	' document to xdg-open, so there xdg-open is started itself.
+	Public Sub SetExcelVisible(ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer)
+		If Me.InvokeRequired Then
+			Me.Invoke(New SetExcelVisibleInvoker(AddressOf SetExcelVisible), lpOperation, lpFile, lpParameters, lpDirectory, nShowCmd)
+		ElseIf Environment.OSVersion.Platform = PlatformID.Unix Then
+			Process.Start("xdg-open", """" & lpFile & """")
+		Else
+			Process.Start(New ProcessStartInfo(lpFile) With {.UseShellExecute = True, .Verb = lpOperation})
+		End If
+	End Sub
+
+	Public Sub SetLblContatoreText(ByVal TextToDisplay As String)
+		If lblContatore.InvokeRequired Then
+			lblContatore.Invoke(New SetLblContatoreTextInvoker(AddressOf SetLblContatoreText), TextToDisplay)
+		Else
+			lblContatore.Text = TextToDisplay
+		End If
+	End Sub
+
+	' Command line: <file> [SERKEY|LISTINI]. The job runs off the form's thread, in an STA thread
+	' since it uses the clipboard, and ends the program itself.
+	Private Sub Form1_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+		Dim argomenti() As String = Environment.GetCommandLineArgs()
+		Dim lavoro As System.Threading.Thread
+		nomefile = argomenti(1)
+		If argomenti.Length > 2 AndAlso argomenti(2) = "LISTINI" Then
+			lavoro = New System.Threading.Thread(Sub() listini(nomefile))
+		Else
+			lavoro = New System.Threading.Thread(Sub() WorkNormally(argomenti.Length > 2 AndAlso argomenti(2) = "SERKEY"))
+		End If
+		lavoro.SetApartmentState(System.Threading.ApartmentState.STA)
+		lavoro.Start()
+	End Sub
 	
 	Private Structure foglio
 		Dim Nome As String
