@@ -24,7 +24,7 @@ Partial Friend Class Form1
     Private ExcelLanguageId As Integer
     Private str1 As String
     ''' <summary>
-    ''' Replaces only the first cell in row NrRiga whose value equals txtCercato, looking at columns
+    ''' Replaces only the first cell in row NrRiga whose text equals txtCercato, looking at columns
     ''' 1 to at most 30, and returns whether one was replaced.
     ''' </summary>
     Public Function ControllaRiga(ByVal NrRiga As Short, ByVal NrColonne As Short, ByVal txtCercato As String, ByVal txtReplace As String) As Boolean
@@ -33,7 +33,7 @@ Partial Friend Class Form1
         nc = 30
         If NrColonne <= 30 Then nc = NrColonne
         For n1 = 1 To nc
-            If oggexcel.ActiveSheet.Cells(NrRiga, n1).Value = txtCercato Then
+            If oggexcel.ActiveSheet.Cells(NrRiga, n1).Text = txtCercato Then
                 oggexcel.ActiveSheet.Cells(NrRiga, n1).Value = txtReplace
                 Trovato = True
                 Exit For

@@ -337,7 +337,7 @@ Partial Friend Class Form1
         ' letto is False only when the type line had a "Z" field; otherwise the values in column
         ' colonna are trimmed.
         If letto = True Then
-            For I = 1 To k - 1
+            For I = 1 To k
                 oggexcel.ActiveSheet.Cells(I, colonna).Value = Trim(oggexcel.ActiveSheet.Cells(I, colonna).Value)
                 Application.DoEvents()
             Next

@@ -58,6 +58,35 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub SerkeyRowsAreReplacedAndHighlighted()
+        Dim file = NewFile("serkey.txt", Fields("A", "2", "A", ""), Fields("Codice", "Prezzo", "Nota", ""),
+                           Fields("R1", "1.5", "int=SERKEY"), Fields("int=SERKEY", "2.5", "n"), Fields("R3", "3.5", "n"))
+        Dim run = Start(file, "SERKEY")
+        Assert.Empty(run.Messages)
+        Dim book = Workbook(file)
+        Dim sheet = book.GetSheetAt(0)
+        Assert.Equal("SERKEY", sheet.GetRow(1).GetCell(2).StringCellValue)
+        Assert.Equal("SERKEY", sheet.GetRow(2).GetCell(0).StringCellValue)
+        For r = 1 To 3
+            For c = 0 To 2
+                Dim style = sheet.GetRow(r).GetCell(c).CellStyle
+                Assert.Equal(r < 3, style.FillForegroundColor = HSSFColor.Red.Index)
+                Assert.Equal(r < 3, style.GetFont(book).IsBold)
+            Next
+        Next
+        Assert.Equal(2.5, sheet.GetRow(2).GetCell(1).NumericCellValue)
+    End Sub
+
+    <Fact>
+    Public Sub LastColumnIsTrimmedToTheLastRow()
+        Dim file = NewFile("trim.txt", Fields("A", "A", ""), Fields("Codice", "Nota", ""), Fields("R1", "  uno  "), Fields("R2", "  due  "))
+        Assert.Equal(0, Start(file).ExitCode)
+        Dim book = Workbook(file)
+        Assert.Equal("uno", book.GetSheetAt(0).GetRow(1).GetCell(1).StringCellValue)
+        Assert.Equal("due", book.GetSheetAt(0).GetRow(2).GetCell(1).StringCellValue)
+    End Sub
+
+    <Fact>
     Public Sub MissingFileShowsTheErrorAndEnds()
         Dim run = Start(Path.Combine(Directory.CreateTempSubdirectory("expo").FullName, "export.txt"))
         Assert.Equal(0, run.ExitCode)
