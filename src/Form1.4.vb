@@ -9,8 +9,7 @@ Partial Friend Class Form1
 		Dim intPosY As Short
 		Dim unione As Short
         Dim Altezzariga As Double
-		' With an empty stile nothing is written to the cell, and only the row height step at the
-		' end runs.
+		' With an empty stile only the value is written, and the row height step at the end runs.
 		If stile <> "" Then
 			'allineamento orizzontale
 			If ArrStili(CShort(stile)).AllineamentoOriz <> "" Then
@@ -194,13 +193,12 @@ Partial Friend Class Form1
 				If intPosX <> 0 And intPosY <> 0 Then
 					If unione <> 0 Then
                         ' Rows Row to Row + unione - 1 are merged, for example Row 10 with unione
-                        ' 3 merges rows 10 to 12. Row then moves forward by one only, whatever
-                        ' unione is.
+                        ' 3 merges rows 10 to 12. Row then moves on to the block's last row.
                         oWbk.Sheets(foglio_Renamed).Range(UpgradeSupport.ExcelGlobal_definst.Cells(Row, intPosX), UpgradeSupport.ExcelGlobal_definst.Cells(Row + unione - 1, intPosY)).MergeCells = True
                         ' Row is not declared here, so the new value outlives this call. The row
-                        ' height, number format, wrap and value steps below all use the advanced
-                        ' row.
-                        Row = Row + 1
+                        ' height, number format and wrap steps below use the block's last row, and
+                        ' the value goes to its first row.
+                        Row = Row + unione - 1
 					Else
                         oWbk.Sheets(foglio_Renamed).Range(UpgradeSupport.ExcelGlobal_definst.Cells(Row, intPosX), UpgradeSupport.ExcelGlobal_definst.Cells(Row, intPosY)).MergeCells = True
 					End If
@@ -296,6 +294,8 @@ Partial Friend Class Form1
                     oWbk.Sheets(foglio_Renamed).Cells(Row, colonna) = valore
                 End If
 			End If
+		Else
+			oWbk.Sheets(foglio_Renamed).Cells(Row, colonna) = valore
 		End If
         Altezzariga = oWbk.Sheets(foglio_Renamed).Rows(Row).RowHeight
         ' Writing the current height back sets it explicitly on the row, and this runs on every
