@@ -88,7 +88,7 @@ TrattaErrore:
 		
 		' The paste keystroke later goes to whichever window is active, so this form must not keep
 		' focus.
-		Me.Hide()
+		Me.Invoke(New MethodInvoker(AddressOf Me.Hide))
 		FileOpen(1, nomefile, OpenMode.Input)
 		' The first line is read and dropped, so it never reaches the sheet.
 		If Not EOF(1) Then riga = LineInput(1)

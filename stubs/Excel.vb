@@ -36,7 +36,10 @@ Namespace Microsoft.Office.Interop.Excel
     Public Class ApplicationClass
         Inherits Application
 
+        ' With the environment variable EXPO_NO_EXCEL set, creating Excel fails with error 429, as COM
+        ' does on a PC without Excel.
         Public Sub New()
+            If Environment.GetEnvironmentVariable("EXPO_NO_EXCEL") <> "" Then Err.Raise(429)
             Running = Me
         End Sub
     End Class

@@ -86,6 +86,18 @@ Public Class ExportTests
         Assert.Equal("due", book.GetSheetAt(0).GetRow(2).GetCell(1).StringCellValue)
     End Sub
 
+    ' Error 429 when Excel is created hands the file to OpenOffice, which ends the program.
+    <Fact>
+    Public Sub WithoutExcelTheExportGoesToOpenOffice()
+        Dim file = NewFile("calc.txt", Fields("A", "0", ""), Fields("Codice", "Numero", ""), Fields("x", "42"))
+        Dim before = IO.File.ReadAllBytes(file)
+        Dim run = Start(file, Name:="EXPO_NO_EXCEL", Value:="1")
+        Assert.Equal(0, run.ExitCode)
+        Assert.Empty(run.Messages)
+        Assert.False(IO.File.Exists(Path.ChangeExtension(file, "xls")))
+        Assert.Equal(before, IO.File.ReadAllBytes(file))
+    End Sub
+
     <Fact>
     Public Sub MissingFileShowsTheErrorAndEnds()
         Dim run = Start(Path.Combine(Directory.CreateTempSubdirectory("expo").FullName, "export.txt"))
