@@ -86,6 +86,17 @@ Public Class ExportTests
         Assert.Equal("due", book.GetSheetAt(0).GetRow(2).GetCell(1).StringCellValue)
     End Sub
 
+    ' Code page 850 letters become their Windows ones, in the source and in the workbook.
+    <Fact>
+    Public Sub DosAccentedLettersAreMapped()
+        Dim file = NewFile("dos.txt", Fields("A", "A", ""), Fields("Luogo", "Nota", ""), Fields("Citt" & ChrW(&H85), "Perch" & ChrW(&H8A)))
+        Assert.Equal(0, Start(file).ExitCode)
+        Dim book = Workbook(file)
+        Assert.Equal("Città", book.GetSheetAt(0).GetRow(1).GetCell(0).StringCellValue)
+        Assert.Equal("Perchè", book.GetSheetAt(0).GetRow(1).GetCell(1).StringCellValue)
+        Assert.Contains("Citt" & ChrW(&HE0) & vbTab & "Perch" & ChrW(&HE8) & vbCrLf, IO.File.ReadAllText(file, Text.Encoding.Latin1))
+    End Sub
+
     ' Error 429 when Excel is created hands the file to OpenOffice, which ends the program.
     <Fact>
     Public Sub WithoutExcelTheExportGoesToOpenOffice()
