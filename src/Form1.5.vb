@@ -164,12 +164,13 @@ TrattaErrore:
 	' since it uses the clipboard, and ends the program itself.
 	Private Sub Form1_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		Dim argomenti() As String = Environment.GetCommandLineArgs()
+		Dim opzione As String = If(argomenti.Length > 2, argomenti(2), "")
 		Dim lavoro As System.Threading.Thread
 		nomefile = argomenti(1)
-		If argomenti.Length > 2 AndAlso argomenti(2) = "LISTINI" Then
+		If opzione = "LISTINI" Then
 			lavoro = New System.Threading.Thread(Sub() listini(nomefile))
 		Else
-			lavoro = New System.Threading.Thread(Sub() WorkNormally(argomenti.Length > 2 AndAlso argomenti(2) = "SERKEY"))
+			lavoro = New System.Threading.Thread(Sub() WorkNormally(opzione = "SERKEY"))
 		End If
 		lavoro.SetApartmentState(System.Threading.ApartmentState.STA)
 		lavoro.Start()

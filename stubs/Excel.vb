@@ -78,7 +78,7 @@ Namespace Microsoft.Office.Interop.Excel
                 Dim fields = Split(lines(StartRow + r - 2), vbTab)
                 For c = 1 To fields.Length
                     Dim cell As Range = sheet.Cells(r, c)
-                    Dim type As Integer = 1
+                    Dim type As Integer
                     Dim day As Date
                     types.TryGetValue(c, type)
                     If fields(c - 1) = "" Then
