@@ -29,9 +29,9 @@ Partial Friend Class Form1
         On Error GoTo TrattaErrore
         str1 = ""
         oggexcel = New Microsoft.Office.Interop.Excel.ApplicationClass
-        ' Picks the format strings below. With language id 1040 they use "." for thousands, ","
-        ' for decimals and "gg/mm/aaaa" for dates. Otherwise they use the "#,##0.00" and
-        ' "dd/mm/yyyy" forms.
+        ' Picks the format strings below. With language id 1040 they are set through
+        ' NumberFormatLocal, in Italian notation: "." for thousands, "," for decimals and
+        ' "gg/mm/aaaa" for dates. Otherwise NumberFormat takes the "#,##0.00" and "dd/mm/yyyy" forms.
         ExcelLanguageId = oggexcel.LanguageSettings.LanguageID(MsoAppLanguageID.msoLanguageIDInstall)
         oggexcel.SheetsInNewWorkbook = 1
         letto = True
@@ -263,57 +263,57 @@ Partial Friend Class Form1
                         Case 0   ' segnatura ad interi senza parte decimale
                             If ExcelLanguageId = 1040 Then
                                 ' Formats rows 2 to k only, which leaves the title row as text.
-                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#.##0"
+                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0"
                             End If
                         Case 1   'segnatura a un decimale
                             If ExcelLanguageId = 1040 Then
-                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#.##0,0"
+                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,0"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.0"
                             End If
                         Case 2  'segnatura con due decimali
                             If ExcelLanguageId = 1040 Then
-                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#.##0,00"
+                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,00"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.00"
                             End If
                         Case 3 'segnatura a 3 decimali
                             If ExcelLanguageId = 1040 Then
-                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#.##0,000"
+                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,000"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.000"
                             End If
                         Case 4 '4 decimali
                             If ExcelLanguageId = 1040 Then
-                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#.##0,0000"
+                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,0000"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.0000"
                             End If
                         Case 5 '5 decimali
                             If ExcelLanguageId = 1040 Then
-                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#.##0,00000"
+                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,00000"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.00000"
                             End If
                         Case 6 ' 6 decimali
                             If ExcelLanguageId = 1040 Then
-                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#.##0,000000"
+                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,000000"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.000000"
                             End If
                         ' Two decimals with no thousands separator.
                         Case 7   'segnatura neutra a 2 decimali su impostazione server tedesco.
                             If ExcelLanguageId = 1040 Then
-                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "0,00"
+                                oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "0,00"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "0.00"
                             End If
                     End Select
                 Case 4
                     If ExcelLanguageId = 1040 Then
-                        oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "gg/mm/aaaa"
+                        oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "gg/mm/aaaa"
                     Else
                         oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "dd/mm/yyyy"
                     End If

@@ -316,6 +316,28 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ' A format in the notation of the PC's language, kept as NumberFormat keeps it, in English: the
+        ' culture's decimal and thousands separators become "." and ",", and Italian's date codes g
+        ' (day) and a (year) become d and y.
+        Public WriteOnly Property NumberFormatLocal As String
+            Set(ByVal value As String)
+                Dim culture = CultureInfo.CurrentCulture
+                Dim english = ""
+                For Each c As String In value
+                    If c = culture.NumberFormat.NumberDecimalSeparator Then
+                        english &= "."
+                    ElseIf c = culture.NumberFormat.NumberGroupSeparator Then
+                        english &= ","
+                    ElseIf culture.TwoLetterISOLanguageName = "it" Then
+                        english &= Replace(Replace(c, "g", "d"), "a", "y")
+                    Else
+                        english &= c
+                    End If
+                Next
+                NumberFormat = english
+            End Set
+        End Property
+
         Public WriteOnly Property HorizontalAlignment As Object
             Set(ByVal value As Object)
                 Restyle("HorizontalAlignment=" & value, Sub(style)

@@ -36,6 +36,17 @@ Public Class ExportTests
         Assert.Equal(String.Join(vbCrLf, lines) & vbCrLf, IO.File.ReadAllText(file))
     End Sub
 
+    ' On an Italian PC the formats are given in Italian and kept, as Excel keeps them, in English.
+    <Fact>
+    Public Sub ItalianFormatsAreKeptInEnglish()
+        Dim file = NewFile("italiano.txt", Fields("2", "D", "A", ""), Fields("Prezzo", "Data", "Nota", ""), Fields("1.234,5", "01/02/2024", "x"))
+        Assert.Equal(0, Start(file, Name:="LANG", Value:="it_IT.UTF-8").ExitCode)
+        Dim data = Workbook(file).GetSheetAt(0).GetRow(1)
+        Assert.Equal(1234.5, data.GetCell(0).NumericCellValue)
+        Assert.Equal("#,##0.00", data.GetCell(0).CellStyle.GetDataFormatString())
+        Assert.Equal("dd/mm/yyyy", data.GetCell(1).CellStyle.GetDataFormatString())
+    End Sub
+
     ' A "Z" field ends the types read, so the columns after it stay text, and the last column is not
     ' trimmed.
     <Fact>

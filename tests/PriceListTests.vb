@@ -49,6 +49,16 @@ Public Class PriceListTests
         Assert.Equal("Roma", Workbook(file).GetSheet("Hotel0").GetRow(0).GetCell(0).StringCellValue)
     End Sub
 
+    ' On an Italian PC the euro format is given in Italian and kept, as Excel keeps it, in English.
+    <Fact>
+    Public Sub ItalianEuroFormatIsKeptInEnglish()
+        Dim file = NewFile("prezzi.txt", "@STILE_INI", "1{", "decimali=2", "}", "@FOGLIO_INI", "NOME=Listino", "@FOGLIO_FIN", "@DATI", "120,5|1")
+        Start(file, "LISTINI", "LANG", "it_IT.UTF-8")
+        Dim price = Workbook(file).GetSheet("Listino").GetRow(0).GetCell(0)
+        Assert.Equal(120.5, price.NumericCellValue)
+        Assert.Equal("€ #,##0.00", price.CellStyle.GetDataFormatString())
+    End Sub
+
     ' A style name must be a number; the message tells where the bad line is, and nothing is saved.
     <Fact>
     Public Sub BadLineShowsWhereItIsAndSavesNothing()
