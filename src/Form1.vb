@@ -88,11 +88,6 @@ Partial Friend Class Form1
         FileOpen(FileExport, nomefile, OpenMode.Input)
         While Not EOF(1)
             linea = LineInput(FileExport)
-            For I = 1 To Len(linea)
-                If Asc(Mid(linea, I, 1)) > 127 Then
-                    Mid(linea, I, 1) = Chr(f_winpc(Asc(Mid(linea, I, 1))))
-                End If
-            Next I
             If linea <> "" Then N = N + 1
             k = k + 1
             Select Case k
@@ -156,7 +151,7 @@ Partial Friend Class Form1
         ' goes from 102 to 101, so the data fill rows 2 to 101. Blank lines are included in k.
         k = k - N2 + 1
         FileClose(FileExport)
-        If k = 0 Then
+        If k = 1 Then
             MsgBox("Non ci sono record, l'esportazione verrà chiusa.")
             End
         End If
