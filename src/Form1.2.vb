@@ -138,9 +138,9 @@ Partial Friend Class Form1
         SetExcelVisible("open", num, Nothing, Nothing, 1)
         End
 err:
-        oWbk.Close(SaveChanges:=False)
+        If Not oWbk Is Nothing Then oWbk.Close(SaveChanges:=False)
 
-        oExc.Quit()
+        If Not oExc Is Nothing Then oExc.Quit()
         oExc = Nothing
         oWbk = Nothing
         ok = Nothing
@@ -160,8 +160,10 @@ err:
     Sub EliminaPageBreaks()
         Dim numpage As Short
         Dim j As Short = 0
-        ' Clears the breaks on columns I, J and K once for each vertical break found.
+        ' Clears the breaks on columns I, J and K once for each vertical break found, until the
+        ' clearing has shrunk the collection below j.
         For j = 1 To oWbk.Sheets(foglio_Renamed).VPageBreaks.Count
+            If j > oWbk.Sheets(foglio_Renamed).VPageBreaks.Count Then Exit For
             numpage = oWbk.Sheets(foglio_Renamed).VPageBreaks(j).Location.Column
             oWbk.Sheets(foglio_Renamed).Columns("J").PageBreak = Excel.Constants.xlNone
             oWbk.Sheets(foglio_Renamed).Columns("I").PageBreak = Excel.Constants.xlNone
