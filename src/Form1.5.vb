@@ -19,12 +19,12 @@ Partial Friend Class Form1
 		
 		Text1.SelectionStart = 0
 		Text1.SelectionLength = Len(Text1.Text)
-		Text1.SelectionLength = 1000
 		Text1.Focus()
 		' SendKeys types into whichever control has focus, so Focus must come before this
 		' keystroke.
 		System.Windows.Forms.SendKeys.Send("^{c}")
 		Application.DoEvents()
+		CNTMias = Text1.SelectedText
 		
 		My.Computer.Clipboard.Clear()
 		Sleep(1000)
@@ -68,11 +68,11 @@ Partial Friend Class Form1
 		
 		Exit Sub
 TrattaErrore: 
-		' Only error 521 resumes at the next statement. Any other error leaves the sub without
-		' deleting.
+		' Only error 521 resumes at the next statement. Any other error goes on to the caller.
 		If Err.Number = 521 Then
 			Resume Next
 		End If
+		Err.Raise(Err.Number, Err.Source, Err.Description)
 		
 	End Sub
 	
@@ -117,7 +117,9 @@ TrattaErrore:
 		Application.DoEvents()
 		Sleep(100)
 		sheet.getCellByPosition(0, 0).Setformula("")
-		System.Windows.Forms.SendKeys.Send("^v")
+		' The header cells are read only once the paste has had time to fill them.
+		System.Windows.Forms.SendKeys.SendWait("^v")
+		Sleep(1000)
 		
 		i = 0
 		' Highlights row 0 from the first column rightwards. It stops at the first empty or blank

@@ -123,10 +123,10 @@ Module Module1
         Dim ris As Object
         ' PostMessage queues the maximize and returns without waiting for it.
         ris = PostMessage(hwnd, WM_SYSCOMMAND, SC_MAXIMIZE, 0&)
-        ' cx and cy are the screen size in twips. At 96 DPI a 1920-pixel width becomes 28800.
+        ' cx and cy are the screen size in pixels, as SetWindowPos takes them.
         ris = SetWindowPos(hwnd, HWND_TOP, 0&, 0&, _
-        PixelsToTwipsX(Screen.PrimaryScreen.Bounds.Width), _
-        PixelsToTwipsY(Screen.PrimaryScreen.Bounds.Height), _
+        Screen.PrimaryScreen.Bounds.Width, _
+        Screen.PrimaryScreen.Bounds.Height, _
         SWP_SHOWWINDOW)
 
     End Sub
