@@ -1,9 +1,5 @@
-Imports VB = Microsoft.VisualBasic
-Imports System.Drawing.Printing
-Imports System.ComponentModel
 
 Imports Microsoft.Office.Interop
-Imports System.IO
 
 
 Partial Friend Class Form1

@@ -1,7 +1,5 @@
 Option Strict Off
 Option Explicit On
-Imports Microsoft.Office.Core
-Imports stdole
 Imports Excel = Microsoft.Office.Interop.Excel
 Partial Friend Class Form1
 	Inherits System.Windows.Forms.Form
