@@ -28,7 +28,7 @@ Partial Friend Class Form1
 			If ArrStili(CShort(stile)).AllineamentoVert <> "" Then
                 ' Unlike the horizontal value, this one is not lowercased, so it has to match
                 ' "basso", "centro" or "alto" exactly.
-                sTipoAllineamento = CStr(ArrStili(CShort(stile)).AllineamentoVert)
+                sTipoAllineamento = ArrStili(CShort(stile)).AllineamentoVert
 				If sTipoAllineamento = "basso" Then
                     oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).VerticalAlignment = Microsoft.Office.Interop.Excel.Constants.xlBottom
 				ElseIf sTipoAllineamento = "centro" Then 

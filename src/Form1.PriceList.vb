@@ -18,7 +18,6 @@ Partial Friend Class Form1
     Private CellaMultiplaStile As String
     Private CellaMultipla As String
     Private ExcelLanguageId As Integer
-    Private str1 As String
     ''' <summary>
     ''' Replaces only the first cell in row NrRiga whose text equals txtCercato, looking at columns
     ''' 1 to at most 30, and returns whether one was replaced.
@@ -42,11 +41,10 @@ Partial Friend Class Form1
         On Error GoTo err
         Dim num As String
         Dim a As Short
-        Dim riga, ok, b As Object
+        Dim riga, b As Object
         Dim posizione As Object
         Dim tipo As String
         a = FreeFile()
-        ok = False
         oExc = New Excel.ApplicationClass
         ExcelLanguageId = oExc.LanguageSettings.LanguageID(Microsoft.Office.Core.MsoAppLanguageID.msoLanguageIDInstall)
         oWbk = oExc.Workbooks.Add
@@ -97,7 +95,6 @@ Partial Friend Class Form1
                     ElseIf LCase(Mid(riga, 1, 3)) = "@ci" Or LCase(Mid(riga, 1, 3)) = "@cf" Then
                         If LCase(Mid(riga, 1, 3)) = "@ci" Then
                             CI = True
-                            posizione = 0
                             posizione = InStr(riga, "|")
                             ' Keeps the three characters starting at the first "|". For example,
                             ' "@ci|12" gives "|12", which is appended to the collected text when
@@ -130,7 +127,6 @@ Partial Friend Class Form1
         oExc.Quit()
         oExc = Nothing
         oWbk = Nothing
-        ok = Nothing
         SetExcelVisible("open", num, Nothing, Nothing, 1)
         End
 err:
@@ -139,7 +135,6 @@ err:
         If Not oExc Is Nothing Then oExc.Quit()
         oExc = Nothing
         oWbk = Nothing
-        ok = Nothing
         ' Reports the section, the Excel row, the file line and its text so the bad input can be
         ' found.
         MsgBox("Listini" & vbNewLine & "Tipo: " & tipo & vbNewLine & "NrRiga Excel: " & Row & "|NrRiga file: " & b & vbNewLine & "Riga: " & riga & vbNewLine & Err.Description)
@@ -154,13 +149,11 @@ err:
         Next j
     End Sub
     Sub EliminaPageBreaks()
-        Dim numpage As Short
         Dim j As Short = 0
         ' Clears the breaks on columns I, J and K once for each vertical break found, until the
         ' clearing has shrunk the collection below j.
         For j = 1 To oWbk.Sheets(foglio_Renamed).VPageBreaks.Count
             If j > oWbk.Sheets(foglio_Renamed).VPageBreaks.Count Then Exit For
-            numpage = oWbk.Sheets(foglio_Renamed).VPageBreaks(j).Location.Column
             oWbk.Sheets(foglio_Renamed).Columns("J").PageBreak = Excel.Constants.xlNone
             oWbk.Sheets(foglio_Renamed).Columns("I").PageBreak = Excel.Constants.xlNone
             oWbk.Sheets(foglio_Renamed).Columns("K").PageBreak = Excel.Constants.xlNone

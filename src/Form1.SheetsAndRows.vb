@@ -140,7 +140,7 @@ Partial Friend Class Form1
                 ScriviCella(scan + 1, desc, test)
             Else
                 If Trim(array_celle(scan)) <> "" Then
-                    desc = (array_celle(scan))
+                    desc = array_celle(scan)
                     ScriviCella(scan + 1, desc, "")
                 End If
             End If

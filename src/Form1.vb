@@ -9,10 +9,8 @@ Partial Friend Class Form1
     Private Sub WorkNormally(ByVal FlagControllaSERKEY As Boolean)
         Dim jj As Single
         Dim vettoriderivati(999)
-        Dim vettocoltest(,) As Object
         Dim vettoriester(999)
         Dim vettotiprif(999)
-        Dim vettoriter(999) As Single
         Dim Id_Serial As Object
         Dim I As Object
         Dim N As Single
@@ -27,7 +25,6 @@ Partial Friend Class Form1
         Dim N2 As Short
         Dim y() As String
         On Error GoTo TrattaErrore
-        str1 = ""
         oggexcel = New Microsoft.Office.Interop.Excel.ApplicationClass
         ' Picks the format strings below. With language id 1040 they are set through
         ' NumberFormatLocal, in Italian notation: "." for thousands, "," for decimals and
@@ -41,7 +38,6 @@ Partial Friend Class Form1
             vettoriderivati(I) = 2
         Next
         k = 0
-        ReDim vettocoltest(2, 0)
 
         NomeSorgInt2 = nomefile & ".tmp"
         ' Taken before files 1 and 2 are opened. The counting loops below test EOF(1) and close

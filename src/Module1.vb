@@ -102,12 +102,10 @@ Module Module1
     ''' </summary>
     Public Function EnumWindowProc(ByVal hwnd As Integer, ByVal lParam As Integer) As Integer
         'usato per massimizzare il programma sia in primo piano
-        Dim temp As String
         Dim sTitle As String
 
 
         sTitle = Space(260)
-        temp = Space(260)
 
         GetWindowText(hwnd, sTitle, 260)
 
@@ -119,11 +117,10 @@ Module Module1
     End Function
 
     Public Sub PortaInPrimoPiano(ByRef hwnd As Object)
-        Dim ris As Object
         ' PostMessage queues the maximize and returns without waiting for it.
-        ris = PostMessage(hwnd, WM_SYSCOMMAND, SC_MAXIMIZE, 0&)
+        PostMessage(hwnd, WM_SYSCOMMAND, SC_MAXIMIZE, 0&)
         ' cx and cy are the screen size in pixels, as SetWindowPos takes them.
-        ris = SetWindowPos(hwnd, HWND_TOP, 0&, 0&, _
+        SetWindowPos(hwnd, HWND_TOP, 0&, 0&, _
         Screen.PrimaryScreen.Bounds.Width, _
         Screen.PrimaryScreen.Bounds.Height, _
         SWP_SHOWWINDOW)
