@@ -1,4 +1,5 @@
 Imports Microsoft.Office.Interop.Excel
+Imports Microsoft.Office.Core
 
 Partial Friend Class Form1
 	Inherits System.Windows.Forms.Form
@@ -225,49 +226,49 @@ Partial Friend Class Form1
 
                     Case 0
 						'zero decimali
-						If ExcelLanguageId = 1040 Then
+						If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormatLocal = "€ #.##0"
 						Else
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormat = "€ #,##0"
                         End If
                     Case 1
 						'uno decimale
-						If ExcelLanguageId = 1040 Then
+						If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormatLocal = "€ #.##0,0"
 						Else
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormat = "€ #,##0.0"
                         End If
                     Case 2
 						'Due decimali
-						If ExcelLanguageId = 1040 Then
+						If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormatLocal = "€ #.##0,00"
 						Else
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormat = "€ #,##0.00"
                         End If
                     Case 3
 						'tre decimali
-						If ExcelLanguageId = 1040 Then
+						If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormatLocal = "€ #.##0,000"
 						Else
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormat = "€ #,##0.000"
                         End If
                     Case 4
 						'quattro decimali
-						If ExcelLanguageId = 1040 Then
+						If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormatLocal = "€ #.##0,0000"
 						Else
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormat = "€ #,##0.0000"
                         End If
                     Case 5
 						'cinque decimali
-						If ExcelLanguageId = 1040 Then
+						If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormatLocal = "€ #.##0,00000"
 						Else
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormat = "€ #,##0.00000"
                         End If
                     Case 6
 						'sei decimali
-						If ExcelLanguageId = 1040 Then
+						If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormatLocal = "€ #.##0,000000"
 						Else
                             oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).NumberFormat = "€ #,##0.000000"

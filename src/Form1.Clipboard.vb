@@ -96,7 +96,7 @@ TrattaErrore:
         While Not EOF(1)
             riga = LineInput(1)
             ' CR LF after each line makes the paste produce one sheet row per input line.
-            testo = testo & riga & Chr(13) & Chr(10)
+            testo = testo & riga & vbCrLf
             Application.DoEvents()
         End While
 		FileClose()

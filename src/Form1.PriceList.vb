@@ -103,7 +103,7 @@ Partial Friend Class Form1
                         Else
                             Row = Row + 1
                             CellaMultipla = Replace(CellaMultipla, "|5", "")
-                            CellaMultipla = Replace(CellaMultipla, Chr(9), "")
+                            CellaMultipla = Replace(CellaMultipla, vbTab, "")
                             ScriviRiga(CellaMultipla & CellaMultiplaStile)
                             CellaMultipla = ""
                             CellaMultiplaStile = ""
@@ -121,13 +121,13 @@ Partial Friend Class Form1
         If IO.File.Exists(num) Then
             IO.File.Delete(num)
         End If
-        oWbk.SaveAs(num, , , , , , Excel.XlSaveAsAccessMode.xlNoChange, 2, , , , )
+        oWbk.SaveAs(num, , , , , , Excel.XlSaveAsAccessMode.xlNoChange, Excel.XlSaveConflictResolution.xlLocalSessionChanges, , , , )
         oWbk.Close(SaveChanges:=False)
 
         oExc.Quit()
         oExc = Nothing
         oWbk = Nothing
-        SetExcelVisible("open", num, Nothing, Nothing, 1)
+        SetExcelVisible("open", num, Nothing, Nothing, SW_NORMAL)
         End
 err:
         If Not oWbk Is Nothing Then oWbk.Close(SaveChanges:=False)

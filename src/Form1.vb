@@ -35,7 +35,7 @@ Partial Friend Class Form1
         ' Every column starts as type 2, text, so columns not described on the type line are
         ' imported as text. Columns are 1-based and index 0 is never used.
         For I = 1 To 999
-            vettoriderivati(I) = 2
+            vettoriderivati(I) = Microsoft.Office.Interop.Excel.XlColumnDataType.xlTextFormat
         Next
         k = 0
 
@@ -96,7 +96,7 @@ Partial Friend Class Form1
                     ' needs a trailing tab on the type line; without one it keeps the default text
                     ' type and is not counted in colonna.
                     For I = 1 To Len(linea)
-                        If Mid(linea, I, 1) <> Chr(9) Then
+                        If Mid(linea, I, 1) <> vbTab Then
                             Id_Serial = Id_Serial + Mid(linea, I, 1)
                         Else
                             colonna = colonna + 1
@@ -107,17 +107,17 @@ Partial Friend Class Form1
                             ' character leaves the column as text with no decimal count.
                             Select Case Mid(Id_Serial, 1, 1)
                                 Case "A"
-                                    vettoriderivati(colonna) = 2
+                                    vettoriderivati(colonna) = Microsoft.Office.Interop.Excel.XlColumnDataType.xlTextFormat
                                 Case "9" '  il valore decremmentato della ascii del carattere all interno della collection
                                     ' la parte dopo la virgola viene utilizzata per individuare i decimali da utilizzare per
                                     ' formattare le colonne in excel.
-                                    vettoriderivati(colonna) = 1
+                                    vettoriderivati(colonna) = Microsoft.Office.Interop.Excel.XlColumnDataType.xlGeneralFormat
                                     vettoriester(colonna) = 2
                                 Case "0", "1", "2", "3", "4", "5", "6", "7"
-                                    vettoriderivati(colonna) = 1
+                                    vettoriderivati(colonna) = Microsoft.Office.Interop.Excel.XlColumnDataType.xlGeneralFormat
                                     vettoriester(colonna) = Val(Mid(Id_Serial, 1, 1))
                                 Case "D"
-                                    vettoriderivati(colonna) = 4
+                                    vettoriderivati(colonna) = Microsoft.Office.Interop.Excel.XlColumnDataType.xlDMYFormat
                                 Case "Z"
                                     ' Undoes the increment so colonna counts only the columns
                                     ' before the "Z" field. Parsing of the type line stops here,
@@ -136,7 +136,7 @@ Partial Friend Class Form1
                     Next I
                 Case 2
                     N2 = N2 + 1
-                    y = Split(linea, Chr(9))
+                    y = Split(linea, vbTab)
             End Select
             ' Both counts leave out the two header lines: with jj = 102 and N2 = 2 the total shown
             ' is 100.
@@ -248,62 +248,62 @@ Partial Friend Class Form1
             oggexcel.ActiveSheet.Cells(1, I).NumberFormat = "@"
             oggexcel.ActiveSheet.Cells(1, I).Value = y(I - 1)
             Select Case vettoriderivati(I)
-                Case 1 'database C o N o 9 ispasscii e prendo solo il numero di parte decimale
+                Case Microsoft.Office.Interop.Excel.XlColumnDataType.xlGeneralFormat 'database C o N o 9 ispasscii e prendo solo il numero di parte decimale
                     oggexcel.ActiveSheet.Cells(1, I).HorizontalAlignment = Microsoft.Office.Interop.Excel.Constants.xlRight
                     Select Case vettoriester(I)
                         Case 0   ' segnatura ad interi senza parte decimale
-                            If ExcelLanguageId = 1040 Then
+                            If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                                 ' Formats rows 2 to k only, which leaves the title row as text.
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0"
                             End If
                         Case 1   'segnatura a un decimale
-                            If ExcelLanguageId = 1040 Then
+                            If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,0"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.0"
                             End If
                         Case 2  'segnatura con due decimali
-                            If ExcelLanguageId = 1040 Then
+                            If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,00"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.00"
                             End If
                         Case 3 'segnatura a 3 decimali
-                            If ExcelLanguageId = 1040 Then
+                            If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,000"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.000"
                             End If
                         Case 4 '4 decimali
-                            If ExcelLanguageId = 1040 Then
+                            If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,0000"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.0000"
                             End If
                         Case 5 '5 decimali
-                            If ExcelLanguageId = 1040 Then
+                            If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,00000"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.00000"
                             End If
                         Case 6 ' 6 decimali
-                            If ExcelLanguageId = 1040 Then
+                            If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "#.##0,000000"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "#,##0.000000"
                             End If
                         ' Two decimals with no thousands separator.
                         Case 7   'segnatura neutra a 2 decimali su impostazione server tedesco.
-                            If ExcelLanguageId = 1040 Then
+                            If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "0,00"
                             Else
                                 oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "0.00"
                             End If
                     End Select
-                Case 4
-                    If ExcelLanguageId = 1040 Then
+                Case Microsoft.Office.Interop.Excel.XlColumnDataType.xlDMYFormat
+                    If ExcelLanguageId = MsoLanguageID.msoLanguageIDItalian Then
                         oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormatLocal = "gg/mm/aaaa"
                     Else
                         oggexcel.ActiveSheet.Range(ExcelGlobal_definst.Cells(2, I), ExcelGlobal_definst.Cells(k, I)).NumberFormat = "dd/mm/yyyy"
@@ -344,7 +344,7 @@ Partial Friend Class Form1
         End With
         ExcelGlobal_definst.ActiveWindow.FreezePanes = True
         oggexcel.Visible = True
-        ExcelGlobal_definst.ActiveWorkbook.SaveAs(nomefile, Microsoft.Office.Interop.Excel.XlWindowState.xlNormal, "", "", False, False, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange)
+        ExcelGlobal_definst.ActiveWorkbook.SaveAs(nomefile, Microsoft.Office.Interop.Excel.XlFileFormat.xlWorkbookNormal, "", "", False, False, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange)
 
         End
 ' On success the End above stops the program, so this label is reached only through On Error.

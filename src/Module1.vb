@@ -105,9 +105,9 @@ Module Module1
         Dim sTitle As String
 
 
-        sTitle = Space(260)
+        sTitle = Space(MAX_PATH)
 
-        GetWindowText(hwnd, sTitle, 260)
+        GetWindowText(hwnd, sTitle, MAX_PATH)
 
         If InStr(1, UCase(sTitle), "OPENOFFICE") Then
             PortaInPrimoPiano(hwnd)

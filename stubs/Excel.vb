@@ -66,7 +66,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         ' Opens the text file, read in the current culture's ANSI code page, as a new workbook of one
         ' sheet: its lines from StartRow on, split on tabs, each field converted by the type that
-        ' FieldInfo gives its column (1 general, 2 text, 4 day/month/year date).
+        ' FieldInfo gives its column (general, text or a day/month/year date).
         Public Sub OpenText(ByVal Filename As Object, Optional ByVal Origin As Object = Nothing, Optional ByVal StartRow As Object = 1, Optional ByVal DataType As Object = Nothing, Optional ByVal TextQualifier As Object = Nothing, Optional ByVal ConsecutiveDelimiter As Object = Nothing, Optional ByVal Tab As Object = Nothing, Optional ByVal Semicolon As Object = Nothing, Optional ByVal Comma As Object = Nothing, Optional ByVal Space As Object = Nothing, Optional ByVal Other As Object = Nothing, Optional ByVal OtherChar As Object = Nothing, Optional ByVal FieldInfo As Object = Nothing)
             Dim types As New Dictionary(Of Integer, Integer)
             For Each pair In FieldInfo
@@ -82,10 +82,10 @@ Namespace Microsoft.Office.Interop.Excel
                     Dim day As Date
                     types.TryGetValue(c, type)
                     If fields(c - 1) = "" Then
-                    ElseIf type = 2 Then
+                    ElseIf type = XlColumnDataType.xlTextFormat Then
                         cell.NumberFormat = "@"
                         cell.Value = fields(c - 1)
-                    ElseIf type = 4 AndAlso Date.TryParseExact(fields(c - 1), {"d/M/yyyy", "d/M/yy"}, CultureInfo.InvariantCulture, DateTimeStyles.None, day) Then
+                    ElseIf type = XlColumnDataType.xlDMYFormat AndAlso Date.TryParseExact(fields(c - 1), {"d/M/yyyy", "d/M/yy"}, CultureInfo.InvariantCulture, DateTimeStyles.None, day) Then
                         cell.NumberFormat = "m/d/yy"
                         cell.Value = day
                     Else
@@ -692,6 +692,16 @@ Namespace Microsoft.Office.Interop.Excel
         xlThick = 4
     End Enum
 
+    Public Enum XlColumnDataType
+        xlGeneralFormat = 1
+        xlTextFormat = 2
+        xlDMYFormat = 4
+    End Enum
+
+    Public Enum XlFileFormat
+        xlWorkbookNormal = -4143
+    End Enum
+
     Public Enum XlPageOrientation
         xlPortrait = 1
         xlLandscape = 2
@@ -705,16 +715,16 @@ Namespace Microsoft.Office.Interop.Excel
         xlNoChange = 1
     End Enum
 
+    Public Enum XlSaveConflictResolution
+        xlLocalSessionChanges = 2
+    End Enum
+
     Public Enum XlTextParsingType
         xlDelimited = 1
     End Enum
 
     Public Enum XlTextQualifier
         xlTextQualifierDoubleQuote = 1
-    End Enum
-
-    Public Enum XlWindowState
-        xlNormal = -4143
     End Enum
 
 End Namespace

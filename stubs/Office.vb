@@ -6,6 +6,10 @@ Namespace Microsoft.Office.Core
         msoLanguageIDInstall = 1
     End Enum
 
+    Public Enum MsoLanguageID
+        msoLanguageIDItalian = 1040
+    End Enum
+
     Public Class LanguageSettings
         ' The language of this PC: the current culture's locale id (1040 for Italian).
         Public ReadOnly Property LanguageID(ByVal Id As MsoAppLanguageID) As Integer
