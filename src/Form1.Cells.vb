@@ -140,8 +140,8 @@ Partial Friend Class Form1
 			
 			
 			'Stile Carattere
-			If ArrStili(CShort(stile)).Font_Renamed <> "" Then
-				oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).Font.Name = ArrStili(CShort(stile)).Font_Renamed
+			If ArrStili(CShort(stile)).Font <> "" Then
+				oWbk.Sheets(foglio_Renamed).Cells(Row, colonna).Font.Name = ArrStili(CShort(stile)).Font
 			End If
 			
 			

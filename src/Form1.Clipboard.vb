@@ -199,7 +199,7 @@ TrattaErrore:
 		Dim AllineamentoVert As String
 		Dim ControlloTesto As String
 		Dim BackgroundColor As String
-		Dim Font_Renamed As String
+		Dim Font As String
 		Dim Grassetto As String
 		Dim Sottolineato As String
 		Dim Corsivo As String

@@ -191,7 +191,7 @@ err:
                 Case "controllo_testo"
                     ArrStili(CShort(NomeStile)).ControlloTesto = s
                 Case "font"
-                    ArrStili(CShort(NomeStile)).Font_Renamed = s
+                    ArrStili(CShort(NomeStile)).Font = s
                 Case "grassetto"
                     ArrStili(CShort(NomeStile)).Grassetto = s
                 Case "corsivo"
