@@ -1,5 +1,5 @@
 ' Stand-in for the members of Visual Basic's run-time library (Microsoft.VisualBasic.FileSystem) that
-' Expo's jobs call on files. Mono's run-time reads and writes FileOpen files as UTF-8; on Windows they
+' Expo calls on files. Mono's run-time reads and writes FileOpen files as UTF-8; on Windows they
 ' are in the ANSI code page, as here. Compiled into Expo, so that the calls in src/ bind to it.
 Imports System.IO
 
