@@ -30,7 +30,8 @@ Module Expo
     Public Function Start(File As String, Optional Switch As String = "", Optional Name As String = Nothing, Optional Value As String = Nothing) As Run
         Dim trace = Path.GetTempFileName()
         Dim info As New ProcessStartInfo("xvfb-run") With {.RedirectStandardOutput = True, .RedirectStandardError = True}
-        For Each argument In {"-a", "bash", "-c",
+        ' Mono connects to the display twice; with no reset in between, the second connection can't fail.
+        For Each argument In {"-a", "-s", "-screen 0 1280x1024x24 -noreset", "bash", "-c",
             "mono --trace=M:Microsoft.VisualBasic.Interaction:MsgBox ""$0"" ""$@"" > ""$TRACE"" 2>&1 & p=$!; " &
             "while kill -0 $p 2>/dev/null; do grep -q Interaction:MsgBox ""$TRACE"" && xdotool search --name '^Expo$' key --window %@ Return; sleep 0.5; done; wait $p",
             Exe, File}
